@@ -16,16 +16,16 @@ Public Class Form_Pusta
 			Okno_Statusu = New Form_Pusta With {.Text = "Status"}
 			Okno_Statusu.Controls.Add(Okno_Statusu.Opisy)
 		End If
+		Okno_Statusu.TopMost = Na_Wierzchu
+		Okno_Statusu.Show()
 		With Okno_Statusu.Opisy
 			If Wyczysc Then .Clear()
 			If Tytul <> "" Then Okno_Statusu.Text = Tytul
-			.SelectionStart = .TextLength
-			.SelectionColor = If(Opis.StartsWith("#C"), Color.Red, .ForeColor)
+			.Select(.TextLength, 0)
 			.SelectionFont = New Font(.Font, If(Pogrubienie, FontStyle.Bold, FontStyle.Regular))
-			.AppendText(If(Opis.StartsWith("#C"), Opis.Substring(2), Opis) & vbCrLf)
+			.SelectionColor = If(Opis.StartsWith("#C"), Color.Red, .ForeColor)
+			.SelectedText = If(Opis.StartsWith("#C"), Opis.Substring(2), Opis) & vbCrLf
 		End With
-		Okno_Statusu.TopMost = Na_Wierzchu
-		Okno_Statusu.Show()
 	End Sub
 
 End Class

@@ -10,6 +10,39 @@ Namespace JK_Struktury
 		Public Property PKPIRWiersze_v02 As New List(Of PKPIRWiersz_v02)
 		Public Property PKPIRWiersze_v03 As New List(Of PKPIRWiersz_v03)
 
+		''' <summary>
+		''' Czyta plik XML JPK_PKPiR. Elementy po nazwie lokalnej (warianty mają własne przestrzenie
+		''' nazw); WariantFormularza (1, 2 lub 3) wybiera listę wierszy.
+		''' </summary>
+		Public Shared Function Wczytaj_Plik(Sciezka As String) As JK_JPK_PkPiR_Class
+			Dim Plik As XDocument = XDocument.Load(Sciezka)
+			Dim Wynik As New JK_JPK_PkPiR_Class
+			Dim Wariant As String = Plik.Descendants.First(Function(e) e.Name.LocalName = "WariantFormularza").Value.Trim
+			For Each Element In Plik.Descendants
+				Select Case Element.Name.LocalName
+					Case "PKPIRSpis"
+						Wynik.PKPIR_Spisy_v02.Add(Ustaw(New PKPIR_Spis_v02 With {.ID = Wynik.PKPIR_Spisy_v02.Count + 1}, Element))
+					Case "PKPIRWiersz"
+						If Wariant = "1" Then Wynik.PKPIRWiersze_v01.Add(Ustaw(New PKPIRWiersz_v01, Element))
+						If Wariant = "2" Then Wynik.PKPIRWiersze_v02.Add(Ustaw(New PKPIRWiersz_v02, Element))
+						If Wariant = "3" Then Wynik.PKPIRWiersze_v03.Add(Ustaw(New PKPIRWiersz_v03, Element))
+				End Select
+			Next
+			Return Wynik
+		End Function
+
+		''' <summary>
+		''' Każdy element podrzędny (K_1, K_16A, P_5A...) ustawia właściwość o nazwie zaczynającej się
+		''' od jego nazwy i "_", w zapisie XML (daty rrrr-MM-dd, kwoty z kropką).
+		''' </summary>
+		Private Shared Function Ustaw(Of T)(Obiekt As T, Element As XElement) As T
+			For Each Pole In Element.Elements
+				Dim Wlasciwosc = GetType(T).GetProperties.FirstOrDefault(Function(p) p.Name.StartsWith(Pole.Name.LocalName & "_"))
+				If Wlasciwosc IsNot Nothing Then Wlasciwosc.SetValue(Obiekt, Convert.ChangeType(Pole.Value, Wlasciwosc.PropertyType, CultureInfo.InvariantCulture))
+			Next
+			Return Obiekt
+		End Function
+
 	End Class
 
 	Public Class PKPIR_Spis_v02
