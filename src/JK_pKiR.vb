@@ -96,7 +96,7 @@ Public Module JK_pKiR
 
 					' wParam 0 stops the grid repainting during the load. A nonzero wParam, as
 					' sent after the insert, lets it repaint again.
-					SendMessage(Form1.DGV_Wiersze_v01.Handle, WM_SETREDRAW, 0, 0)
+					SendMessage(Form1.DGV_Spis.Handle, WM_SETREDRAW, 0, 0)
 					My.Application.DoEvents()
 
 					' The delete runs before the batch insert, and the two do not share a
@@ -284,7 +284,7 @@ Public Module JK_pKiR
 					Form1.TSL_Status.Text = "Wczytywanie danych wierszy..."
 					My.Application.DoEvents()
 
-					SendMessage(Form1.DGV_Wiersze_v01.Handle, WM_SETREDRAW, 0, 0)
+					SendMessage(Form1.DGV_Wiersze_v02.Handle, WM_SETREDRAW, 0, 0)
 					My.Application.DoEvents()
 
 					Tabela_WykonajPolecenie("delete from dbo.JK_JPK_PkPiR_v02_Wiersze", False, 0)
@@ -388,7 +388,7 @@ Public Module JK_pKiR
 					Form1.TSL_Status.Text = "Wczytywanie danych wierszy..."
 					My.Application.DoEvents()
 
-					SendMessage(Form1.DGV_Wiersze_v01.Handle, WM_SETREDRAW, 0, 0)
+					SendMessage(Form1.DGV_Wiersze_v02.Handle, WM_SETREDRAW, 0, 0)
 					My.Application.DoEvents()
 
 					Tabela_WykonajPolecenie("delete from dbo.JK_JPK_PkPiR_v03_Wiersze", False, 0)
